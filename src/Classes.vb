@@ -41,6 +41,7 @@ End Class
 ''' Draws a bitmap stretched over a bounding box in map units. Colours come from the image itself,
 ''' so the colour structure members return fixed values and their setters ignore input.
 ''' </summary>
+<Serializable()>
 Friend Class DibImagen : Implements IDibujo
 
     Private mvarKey As String

@@ -564,6 +564,32 @@ Public Class CtrMapa
     End Sub
 
     ''' <summary>
+    ''' Each hit record is the number of names, the minimum and maximum depth, then the names. Every
+    ''' name becomes a layer key and item id through RegSelect; records without names, as images and
+    ''' grids leave, add nothing. x and y are window coordinates with y growing upward.
+    ''' </summary>
+    Private Sub ProcessPick(ByVal nHits As Integer, ByVal pickBuff() As Integer, ByVal x As Integer, ByVal y As Integer)
+        Dim Seleccion As New List(Of ObjetosSelec)
+        Dim Posicion As Integer = 0
+        Dim Objeto As ObjetosSelec
+        Dim Texto As String = ""
+        For Hit As Integer = 1 To nHits
+            For Nombre As Integer = 1 To pickBuff(Posicion)
+                Objeto = New ObjetosSelec
+                RegSelect.ObtenerDatos(pickBuff(Posicion + 2 + Nombre), Objeto.Archivo, Objeto.IdObjeto)
+                Objeto.Coordenadas = PixToLog(x, PictureBox1.Height - y)
+                Seleccion.Add(Objeto)
+                Texto &= Objeto.Archivo & ": " & Objeto.IdObjeto & vbCrLf
+            Next
+            Posicion += 3 + pickBuff(Posicion)
+        Next
+        mvar_ObjetosSeleccionados = Seleccion.ToArray()
+        If mvar_MostrarInfo_ObjSel And Seleccion.Count > 0 Then
+            MsgBox(Texto, MsgBoxStyle.Information, "Objetos seleccionados")
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Saved views were fitted to the old picture size, so the history is dropped. Reassigning
     ''' LimitesActuales runs AjustaZoom again with the new width and height.
     ''' </summary>

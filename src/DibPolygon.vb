@@ -6,6 +6,7 @@ Imports Tao.OpenGl
 ''' <summary>
 ''' Map layer that draws the outline of a single polygon as one selectable item.
 ''' </summary>
+<Serializable()>
 Friend Class DibPolygon
     Implements IDibujo
 
@@ -59,7 +60,7 @@ Friend Class DibPolygon
 
 
     <Description("Color de la línea con que se dibujaran los objetos del Shape")> _
-     Public Property ColorLinea() As Color
+     Public Property ColorLinea() As Color Implements IDibujo.ColorLinea
         Get
             Return mvarColorLinea
         End Get
@@ -70,7 +71,7 @@ Friend Class DibPolygon
 
 
     <Description("Grosor de la línea con que se dibujaran los objetos del Shape")> _
-    Public Property GrosorLinea() As Single
+    Public Property GrosorLinea() As Single Implements IDibujo.GrosorLinea
         Get
             Return mvarGrosorLinea
         End Get
@@ -125,7 +126,7 @@ Friend Class DibPolygon
 
     <Description("La estructurea de colores que se usa para dibujar shapes calificados por atributo")> _
     <Browsable(False)> _
-    Public Property EstructuraColor() As ColorStructure
+    Public Property EstructuraColor() As ColorStructure Implements IDibujo.EstructuraColor
         Get
             Return mvarEstructuraColor
         End Get
@@ -134,7 +135,7 @@ Friend Class DibPolygon
         End Set
     End Property
 
-    Public Property Key() As String
+    Public Property Key() As String Implements IDibujo.Key
         Get
             Return mvarKeyPolygon
         End Get

@@ -9,6 +9,7 @@ Imports System.ComponentModel
 ''' Draws a grid as an image, colouring each cell by its value on a colour scale. Colours are
 ''' computed once and cached in mvarColores.
 ''' </summary>
+<Serializable()>
 Friend Class DibRaster
     Implements IDibujo
 

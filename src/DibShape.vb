@@ -8,6 +8,7 @@ Imports Tao.OpenGl
 ''' Map layer built from a shape file. It draws points, polylines, polygon outlines or PolylineZM
 ''' parts, depending on the shape type, and registers drawn items for mouse selection.
 ''' </summary>
+<Serializable()>
 Friend Class DibShape
     Implements IDibujo
 
@@ -68,7 +69,7 @@ Friend Class DibShape
 
 
     <Description("Color de la línea con que se dibujaran los objetos del Shape")> _
-     Public Property ColorLinea() As Color
+     Public Property ColorLinea() As Color Implements IDibujo.ColorLinea
         Get
             Return mvarColorLinea
         End Get
@@ -79,7 +80,7 @@ Friend Class DibShape
 
 
     <Description("Grosor de la línea con que se dibujaran los objetos del Shape")> _
-    Public Property GrosorLinea() As Single
+    Public Property GrosorLinea() As Single Implements IDibujo.GrosorLinea
         Get
             Return mvarGrosorLinea
         End Get
@@ -135,7 +136,7 @@ Friend Class DibShape
 
     <Browsable(False)> _
     <Description("La estructurea de colores que se usa para dibujar shapes calificados por atributo")> _
-    Public Property EstructuraColor() As ColorStructure
+    Public Property EstructuraColor() As ColorStructure Implements IDibujo.EstructuraColor
         Get
             Return mvarEstructuraColor
         End Get
@@ -144,7 +145,7 @@ Friend Class DibShape
         End Set
     End Property
 
-    Public Property Key() As String
+    Public Property Key() As String Implements IDibujo.Key
         Get
             Return mvarKeyShape
         End Get
