@@ -616,6 +616,28 @@ Public Class CtrMapa
     End Sub
 
 
+    Private Sub PictureBox1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseDown
+        mvar_Down = True
+        mvar_MouseInicialLocal = e.Location
+        mvar_MouseInicial = PictureBox1.PointToScreen(e.Location)
+        mvar_MouseFinal = mvar_MouseInicial
+        ' The cursor stays on the picture until MouseUp lifts the confinement.
+        Cursor.Clip = PictureBox1.RectangleToScreen(PictureBox1.ClientRectangle)
+        If mvar_Zoom.EstadoZoom = ClaseZoom.Val_EstadoZoom.Window Then
+            Draw_WindowZoom()
+            FrmZoom.Show()
+        End If
+    End Sub
+
+    Private Sub PictureBox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseMove
+        mvar_CoordenadasReales = PixToLog(e.X, e.Y)
+        Label_XY.Text = "(X= " & mvar_CoordenadasReales.X & ", Y=" & mvar_CoordenadasReales.Y & ")"
+        If mvar_Down And mvar_Zoom.EstadoZoom = ClaseZoom.Val_EstadoZoom.Window Then
+            mvar_MouseFinal = PictureBox1.PointToScreen(e.Location)
+            Draw_WindowZoom()
+        End If
+    End Sub
+
     Private Sub PictureBox1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseUp
         mvar_Down = False
         Dim lowerleft As PointF, upperright As PointF
