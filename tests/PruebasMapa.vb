@@ -105,9 +105,10 @@ Public Module PruebasMapa
 
     Public Sub LasCapasSeManejanPorSuClave()
         Dim m As CtrMapa = NuevoMapa()
-        For Each Clave As String In {"a", "b", "c"}
-            m.AgregarObjeto(Clave, Cuadro(0, 0, 1, 1), 1, Color.Red)
-        Next
+        m.AgregarObjeto("a", Cuadro(0, 0, 1, 1), 1, Color.Red)
+        m.AgregarObjeto("b", Datos("puntos.shp"), 1, Color.Red)
+        m.AgregarObjeto("c", New Bitmap(1, 1), New BoundingBox(0, 1, 0, 1))
+        m.AgregarObjeto("d", Datos("malla.grn"), ColorStructure.DefaultStructure)
         m.SetVisibleTo("b", False)
         m.SetVisibleTo("x", False)
         Afirma(Not m("b").Visible And m("a").Visible And m("x") Is Nothing, "visibilidad por clave")
@@ -116,12 +117,12 @@ Public Module PruebasMapa
         Dim Otro As CtrMapa = NuevoMapa()
         Otro.ObjetosADibujar = m.ObjetosADibujar
         Otro("a").ColorLinea = Color.Blue
-        Afirma(m("a").ColorLinea = Color.Red And Otro.ObjetosADibujar.Count = 3, "el otro control guarda su copia")
+        Afirma(m("a").ColorLinea = Color.Red And Otro.ObjetosADibujar.Count = 4, "el otro control guarda su copia")
         m.EliminarObjeto("a")
         m.EliminarObjeto(New ArrayList From {"b", "x"})
-        Afirma(m.ObjetosADibujar.Keys.Cast(Of String).SequenceEqual({"c"}), "eliminar por clave y por lista")
+        Afirma(m.ObjetosADibujar.Keys.Cast(Of String).OrderBy(Function(k) k).SequenceEqual({"c", "d"}), "eliminar por clave y por lista")
         m.Clear()
-        Afirma(m.ObjetosADibujar.Count = 0 And Otro.ObjetosADibujar.Count = 3, "Clear")
+        Afirma(m.ObjetosADibujar.Count = 0 And Otro.ObjetosADibujar.Count = 4, "Clear")
     End Sub
 
     Public Sub ZoomVentanaLlevaAlRectanguloYZoomPrevioRegresa()
