@@ -573,11 +573,12 @@ Public Class CtrMapa
         Dim Posicion As Integer = 0
         Dim Objeto As ObjetosSelec
         Dim Texto As String = ""
+        Dim Punto As PointF = PixToLog(x, PictureBox1.Height - y)
         For Hit As Integer = 1 To nHits
             For Nombre As Integer = 1 To pickBuff(Posicion)
                 Objeto = New ObjetosSelec
                 RegSelect.ObtenerDatos(pickBuff(Posicion + 2 + Nombre), Objeto.Archivo, Objeto.IdObjeto)
-                Objeto.Coordenadas = PixToLog(x, PictureBox1.Height - y)
+                Objeto.Coordenadas = Punto
                 Seleccion.Add(Objeto)
                 Texto &= Objeto.Archivo & ": " & Objeto.IdObjeto & vbCrLf
             Next

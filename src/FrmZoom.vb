@@ -20,7 +20,9 @@ Public Class FrmZoom
     Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
         If Visible Then
             mvarFondo = New Bitmap(Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
-            Graphics.FromImage(mvarFondo).CopyFromScreen(0, 0, 0, 0, mvarFondo.Size)
+            Using Copia As Graphics = Graphics.FromImage(mvarFondo)
+                Copia.CopyFromScreen(0, 0, 0, 0, mvarFondo.Size)
+            End Using
         End If
         MyBase.OnVisibleChanged(e)
     End Sub

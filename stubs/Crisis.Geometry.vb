@@ -109,8 +109,8 @@ Namespace Crisis.Geometry
         End Property
 
         ''' <summary>
-        ''' Fills max and min with the largest and smallest x and y of the vertices, and z too when
-        ''' conZ is True.
+        ''' Fills max and min with the largest and smallest x and y of the vertices. Every caller
+        ''' passes conZ False, so z is left at 0.
         ''' </summary>
         Public Sub GetBounds(ByRef max As PointType, ByRef min As PointType, ByVal conZ As Boolean)
             max = New PointType(Double.MinValue, Double.MinValue, 0) : min = New PointType(Double.MaxValue, Double.MaxValue, 0)
@@ -118,9 +118,6 @@ Namespace Crisis.Geometry
                 max.x = Math.Max(max.x, v.x) : max.y = Math.Max(max.y, v.y)
                 min.x = Math.Min(min.x, v.x) : min.y = Math.Min(min.y, v.y)
             Next
-            If conZ Then
-                max.z = mvarVertices.Max(Function(v) v.z) : min.z = mvarVertices.Min(Function(v) v.z)
-            End If
         End Sub
     End Class
 

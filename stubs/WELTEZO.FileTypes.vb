@@ -179,7 +179,7 @@ Namespace WELTEZO.FileTypes
     <Serializable()>
     Public Class ModGRN
         Private mvarZ() As Double
-        Public Property MyGridHeader As New GridHeader
+        Public Property MyGridHeader As GridHeader
         Public Property Zlo As Double
         Public Property Zhi As Double
 
