@@ -487,7 +487,7 @@ Public Class CtrMapa
         For Each Entrada2 In mvar_ObjectsToDraw
             ObjetoADibujar2 = Entrada2.Value
             If ObjetoADibujar2.Tipo = TipoObjeto.Shape And ObjetoADibujar2.Visible Then
-                ObjetoADibujar2.Dibujate(PictureBox1.Width, PictureBox1.Width, LimitesActuales, modoDibujo, Entrada2.Key, i, RegSelect)
+                ObjetoADibujar2.Dibujate(PictureBox1.Width, PictureBox1.Height, LimitesActuales, modoDibujo, Entrada2.Key, i, RegSelect)
             End If  ''Dibuja shapes
         Next
 
