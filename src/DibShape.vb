@@ -290,8 +290,9 @@ Friend Class DibShape
     End Sub
 
     ''' <summary>
-    ''' Returns one entry per part, over all records. For point shapes each entry is a PointF; for
-    ''' other types it is a PointF array. Dibujate relies on this split.
+    ''' Returns one entry per part, over all records; a part whose polygon can't be read is left
+    ''' out. For point shapes each entry is a PointF; for other types it is a PointF array.
+    ''' Dibujate relies on this split.
     ''' </summary>
     Private Shared Function AbrirShape(ByVal ShapeCompleto As FileTypes.Shape) As ArrayList
         Dim I As Integer
@@ -353,11 +354,11 @@ Friend Class DibShape
                             Poligonos(K)(L - 1).X = Polis(K)(1).Vertice(L).x
                             Poligonos(K)(L - 1).Y = Polis(K)(1).Vertice(L).Y
                         Next
+                        arr.Add(Poligonos(K))
 
                     Catch ex As Exception
 
                     End Try
-                    arr.Add(Poligonos(K))
 
                 Next
 
