@@ -53,8 +53,8 @@ Friend Class DibImagen : Implements IDibujo
     Private mvarLimitesActuales As Crisis.Geometry.BoundingBox
 
     ''' <summary>
-    ''' Any failure while loading or converting is shown in a message box and not rethrown, so the
-    ''' object is still created.
+    ''' Any failure while loading or converting is shown in a message box and then rethrown, so no
+    ''' object without pixels or limits is created.
     ''' </summary>
     Public Sub New(ByVal key As String, ByVal pathArchivo As String, ByVal Limites As BoundingBox)
         Try
@@ -64,9 +64,11 @@ Friend Class DibImagen : Implements IDibujo
             mvarColores = BMPToByteArray(bm)
             mvarKey = key
             mvarLimites = New WELTEZO.FileTypes.GridHeader(bm.Width, bm.Height, Limites.Xmin, Limites.Xmax, Limites.Ymin, Limites.Ymax)
+            bm.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
+            Throw
         End Try
     End Sub
 

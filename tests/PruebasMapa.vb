@@ -55,6 +55,19 @@ Public Module PruebasMapa
         m.AgregarObjeto("ruta", Ruta, New BoundingBox(-2, 2, 2, 8))
         Dibuja(m)
         Afirma(ColorEn(m, -1.7, 7.5) = Color.Blue.ToArgb() And ColorEn(m, 2.3, 7.5) = m.BackColor.ToArgb(), "imagen desde su ruta")
+        Dim Fallo As Exception = Nothing
+        Using Reloj As New Timer With {.Interval = 300}
+            ' Closes the message box that the failed load shows.
+            AddHandler Reloj.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
+            Reloj.Start()
+            Try
+                m.AgregarObjeto("no", Datos("noexiste.png"), New BoundingBox(0, 1, 0, 1))
+            Catch ex As Exception
+                Fallo = ex
+            End Try
+        End Using
+        Afirma(Fallo IsNot Nothing And m.ObjetosADibujar.Count = 1, "una ruta que no abre da error y no agrega nada")
+        m.DibujarTodo()
     End Sub
 
     Public Sub UnaMallaSeColoreaPorSusValoresYSeRecolorea()
