@@ -378,9 +378,12 @@ Public Class CtrMapa
     End Sub
 
     Private Sub Inicializar()
+        Dim hDCAnterior As IntPtr = hDC
         hDC = User.GetDC(PictureBox1.Handle)
         ''::::: Iniciamos   el OPEGL::::
         ContextoGL.EnableOpenGL(hDC)
+        ' EnableOpenGL has deleted the old context, so its device context can be released.
+        If hDCAnterior <> IntPtr.Zero Then User.ReleaseDC(PictureBox1.Handle, hDCAnterior)
         Me.BringToFront()
         FrmZoom.Visible = False
         PictureBox1.BringToFront()

@@ -13,6 +13,13 @@ Namespace Tao.Platform.Windows
         Public Shared Function GetDC(ByVal windowHandle As IntPtr) As IntPtr
             Return windowHandle
         End Function
+
+        ''' <summary>
+        ''' The window is its own device context: there is nothing to give back.
+        ''' </summary>
+        Public Shared Function ReleaseDC(ByVal windowHandle As IntPtr, ByVal deviceContext As IntPtr) As Integer
+            Return 1
+        End Function
     End Class
 
     Public NotInheritable Class Gdi
