@@ -335,8 +335,7 @@ Public Class CtrMapa
         Gl.glFinish()
 
 
-        ' If the copy fails, the exception is swallowed, the previous image stays in place and the
-        ' cursor stays on WaitCursor.
+        ' If the copy fails, the exception is swallowed and the previous image stays in place.
         Try
             myBitMap = New Bitmap(PictureBox1.Width, PictureBox1.Height)
             gr = Graphics.FromImage(myBitMap)
@@ -344,11 +343,14 @@ Public Class CtrMapa
             ' CopyFromScreen takes whatever is on screen over PictureBox1, so a window covering
             ' the control ends up in the saved image.
             gr.CopyFromScreen(Origen.X, Origen.Y, 0, 0, Me.PictureBox1.Size, CopyPixelOperation.SourceCopy)
+            gr.Dispose()
 
+            Dim ImagenAnterior As Image = PictureBox1.Image
             PictureBox1.Image = myBitMap
-            Me.Cursor = Cursors.Arrow
+            If ImagenAnterior IsNot Nothing Then ImagenAnterior.Dispose()
         Catch ex As Exception
         End Try
+        Me.Cursor = Cursors.Arrow
     End Sub
 
     Public Sub DibujarTodo()
