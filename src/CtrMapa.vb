@@ -694,9 +694,8 @@ Public Class CtrMapa
     Private Sub LLenarHistoriaZoom(ByVal Valor As BoundingBox)
         mvar_HistoriaZoom.Add(Valor)
         Try
-            ' Errors from this trim are swallowed, and the new entry has already been added above
-            ' it, so a failed trim still leaves the history one entry longer.
-            mvar_HistoriaZoom.RemoveRange(10, mvar_HistoriaZoom.Count - 1)
+            ' Only the last 10 views are kept; the newest, now on screen, stays last.
+            If mvar_HistoriaZoom.Count > 10 Then mvar_HistoriaZoom.RemoveRange(0, mvar_HistoriaZoom.Count - 10)
         Catch ex As Exception
         End Try
     End Sub
