@@ -518,7 +518,7 @@ Public Class CtrMapa
         xMin = XInicial * SepX
         xMax = XFinal * SepX
 
-        YInicial = CInt(LimitesActuales.Ymin / SepY)
+        YInicial = CInt(Int(LimitesActuales.Ymin / SepY))
         YFinal = CInt(LimitesActuales.Ymax / SepY) + 1
         yMin = YInicial * SepY
         yMax = YFinal * SepY
