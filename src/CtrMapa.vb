@@ -47,8 +47,7 @@ Public Class CtrMapa
             Return MyBase.BackgroundImage
         End Get
         Set(ByVal value As Image)
-            Dim x = value
-            MyBase.BackgroundImage = x
+            MyBase.BackgroundImage = value
         End Set
     End Property
     <System.ComponentModel.Browsable(False), EditorBrowsable(EditorBrowsableState.Never)> _
@@ -57,8 +56,7 @@ Public Class CtrMapa
             Return MyBase.AutoScroll
         End Get
         Set(ByVal value As Boolean)
-            Dim x = value
-            MyBase.AutoScroll = x
+            MyBase.AutoScroll = value
         End Set
     End Property
 
@@ -68,8 +66,7 @@ Public Class CtrMapa
             Return MyBase.AutoScrollOffset
         End Get
         Set(ByVal value As Point)
-            Dim x = value
-            MyBase.AutoScrollOffset = x
+            MyBase.AutoScrollOffset = value
         End Set
     End Property
 
@@ -79,8 +76,7 @@ Public Class CtrMapa
             Return MyBase.BackgroundImageLayout
         End Get
         Set(ByVal value As ImageLayout)
-            Dim x = value
-            MyBase.BackgroundImageLayout = x
+            MyBase.BackgroundImageLayout = value
         End Set
     End Property
 
