@@ -408,9 +408,9 @@ Public Class CtrMapa
             ' Values above 1000 in magnitude are shown in scientific format. Smaller values are
             ' rounded to three decimals, so 0.12345 shows as "0.123°".
             If Math.Abs(X) > 1000 Then
-                NCaracteres = Format(Math.Round(CDbl(X), 3), "scientific") & "°"
+                NCaracteres = Format(Math.Round(X, 3), "scientific") & "°"
             Else
-                NCaracteres = Math.Round(CDbl(X), 3).ToString & "°"
+                NCaracteres = Math.Round(X, 3).ToString & "°"
             End If
             ' X labels sit 2% of the visible height above the bottom edge. For example, Ymin=10
             ' and Alto=50 put them at y=11.
@@ -426,9 +426,9 @@ Public Class CtrMapa
             Gl.glEnd()
             Dim NCaracteres As String = ""
             If Math.Abs(Y) > 1000 Then
-                NCaracteres = Format(Math.Round(CDbl(Y), 3), "scientific") & "°"
+                NCaracteres = Format(Math.Round(Y, 3), "scientific") & "°"
             Else
-                NCaracteres = Math.Round(CDbl(Y), 3).ToString & "°"
+                NCaracteres = Math.Round(Y, 3).ToString & "°"
             End If
             ColocarTexto(NCaracteres, LimitesActuales.Xmin + LimitesActuales.Ancho * 0.02, Y)
         Next
@@ -561,7 +561,7 @@ Public Class CtrMapa
         ' Going back to render mode returns the number of hits recorded in pickBuff. The count is
         ' negative if the selection buffer overflowed.
         nHits = Gl.glRenderMode(Gl.GL_RENDER)
-        ProcessPick(nHits, pickBuff, CInt(xMouse), CInt(viewport(3) - yMouse))
+        ProcessPick(nHits, pickBuff, xMouse, viewport(3) - yMouse)
     End Sub
 
     ''' <summary>
@@ -701,9 +701,8 @@ Public Class CtrMapa
         Dim Factor As Double
         Dim Centro As New PointF(CSng(mvar_LimitesActuales.Xmin + mvar_LimitesActuales.Xmax) / 2, _
                                           CSng(mvar_LimitesActuales.Ymin + mvar_LimitesActuales.Ymax) / 2)
-        ' Delta is converted to text and then compared as a number. Any positive delta zooms in by
-        ' 1.2 and anything else, including 0, zooms out.
-        If e.Delta.ToString > 0 Then Factor = 1.2 Else Factor = 0.8
+        ' Any positive delta zooms in by 1.2 and anything else, including 0, zooms out.
+        If e.Delta > 0 Then Factor = 1.2 Else Factor = 0.8
         ' The zoom is about the view centre, not the cursor. Example: width 10 becomes 10/1.2≈8.33
         ' when zooming in, or 10/0.8=12.5 when zooming out.
         Dim Xmin As Double = Centro.X - mvar_LimitesActuales.Ancho / Factor / 2
@@ -719,7 +718,7 @@ Public Class CtrMapa
         Dim Factor As Double
         Dim Centro As New PointF(CSng(mvar_LimitesActuales.Xmin + mvar_LimitesActuales.Xmax) / 2, _
                                           CSng(mvar_LimitesActuales.Ymin + mvar_LimitesActuales.Ymax) / 2)
-        If e.Delta.ToString > 0 Then Factor = 1.2 Else Factor = 0.8
+        If e.Delta > 0 Then Factor = 1.2 Else Factor = 0.8
         Dim Xmin As Double = Centro.X - mvar_LimitesActuales.Ancho / Factor / 2
         Dim Xmax As Double = Centro.X + mvar_LimitesActuales.Ancho / Factor / 2
         Dim Ymin As Double = Centro.Y - mvar_LimitesActuales.Alto / Factor / 2
