@@ -365,7 +365,7 @@ Public Class ClaseSeleccion
         ' NumObjetos including its own. For example, adding A with 3 and then B with 5 gives A = 3
         ' and B = 8.
         For i = 1 To Me.Reg.Count
-            mvar_Reg.Item(mvar_Reg.Count - 1).AcumObjetos += CType(Me.Reg(i - 1), EspecifSeleccion).NumObjetos
+            mvar_Reg.Item(mvar_Reg.Count - 1).AcumObjetos += Me.Reg(i - 1).NumObjetos
         Next
 
     End Sub
@@ -383,9 +383,9 @@ Public Class ClaseSeleccion
         ' the total leaves Key and Id_Particular unchanged.
         If Id_Gral > 0 Then
             For i = 1 To Reg.Count
-                If Id_Gral <= CType(Reg(i - 1), EspecifSeleccion).AcumObjetos Then
-                    Key = CType(Reg(i - 1), EspecifSeleccion).Key
-                    Id_Particular = Id_Gral - CType(Reg(i - 2), EspecifSeleccion).AcumObjetos
+                If Id_Gral <= Reg(i - 1).AcumObjetos Then
+                    Key = Reg(i - 1).Key
+                    Id_Particular = Id_Gral - Reg(i - 2).AcumObjetos
                     Exit For
                 End If
             Next
