@@ -468,27 +468,26 @@ Public Class CtrMapa
     Private Sub DibujarObjetos(ByVal modoDibujo As Integer)
 
         Dim i As Integer = 1
-        Dim Entrada, Entrada2 As DictionaryEntry, ObjetoADibujar As IDibujo
+        Dim Entrada As DictionaryEntry, ObjetoADibujar As IDibujo
         ' A new ClaseSeleccion is made on every pass, so it only reflects the last render or pick
         ' pass.
         RegSelect = New ClaseSeleccion()
-        Dim Entrada3 As DictionaryEntry, ObjetoADibujar2, ObjetoADibujar3 As IDibujo
         For Each Entrada In mvar_ObjectsToDraw
             ObjetoADibujar = Entrada.Value
             If ObjetoADibujar.Tipo = TipoObjeto.Imagen And ObjetoADibujar.Visible Then
                 ObjetoADibujar.Dibujate(PictureBox1.Width, PictureBox1.Height, LimitesActuales, modoDibujo, Entrada.Key, 0, RegSelect)
             End If   ''Dibuja Imagenes
         Next
-        For Each Entrada3 In mvar_ObjectsToDraw
-            ObjetoADibujar3 = Entrada3.Value
-            If ObjetoADibujar3.Tipo = TipoObjeto.Raster And ObjetoADibujar3.Visible Then
-                ObjetoADibujar3.Dibujate(PictureBox1.Width, PictureBox1.Height, LimitesActuales, modoDibujo, Entrada3.Key, 0, RegSelect)
+        For Each Entrada In mvar_ObjectsToDraw
+            ObjetoADibujar = Entrada.Value
+            If ObjetoADibujar.Tipo = TipoObjeto.Raster And ObjetoADibujar.Visible Then
+                ObjetoADibujar.Dibujate(PictureBox1.Width, PictureBox1.Height, LimitesActuales, modoDibujo, Entrada.Key, 0, RegSelect)
             End If  ''Dibuja raster
         Next
-        For Each Entrada2 In mvar_ObjectsToDraw
-            ObjetoADibujar2 = Entrada2.Value
-            If ObjetoADibujar2.Tipo = TipoObjeto.Shape And ObjetoADibujar2.Visible Then
-                ObjetoADibujar2.Dibujate(PictureBox1.Width, PictureBox1.Height, LimitesActuales, modoDibujo, Entrada2.Key, i, RegSelect)
+        For Each Entrada In mvar_ObjectsToDraw
+            ObjetoADibujar = Entrada.Value
+            If ObjetoADibujar.Tipo = TipoObjeto.Shape And ObjetoADibujar.Visible Then
+                ObjetoADibujar.Dibujate(PictureBox1.Width, PictureBox1.Height, LimitesActuales, modoDibujo, Entrada.Key, i, RegSelect)
             End If  ''Dibuja shapes
         Next
 
