@@ -641,7 +641,7 @@ Public Class CtrMapa
 
     Private Sub PictureBox1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseUp
         mvar_Down = False
-        Dim lowerleft As PointF, upperright As PointF
+        Dim EsquinaFinal As PointF, EsquinaInicial As PointF
         Dim MaxLon As Double, MinLon As Double, MaxLat As Double, MinLat As Double
         Dim Inicio As PointF
         Dim Fin As PointF
@@ -651,14 +651,13 @@ Public Class CtrMapa
         Cursor.Clip = New Rectangle()
         Select Case mvar_Zoom.EstadoZoom
             Case ClaseZoom.Val_EstadoZoom.Window
-                ' The two corners can be dragged in any direction; Min and Max put them in order,
-                ' whatever the variable names say.
-                lowerleft = PixToLog(e.X, e.Y)
-                upperright = PixToLog(mvar_MouseInicialLocal.X, mvar_MouseInicialLocal.Y)
-                MinLon = Math.Min(upperright.X, lowerleft.X)
-                MaxLon = Math.Max(upperright.X, lowerleft.X)
-                MinLat = Math.Min(upperright.Y, lowerleft.Y)
-                MaxLat = Math.Max(upperright.Y, lowerleft.Y)
+                ' The two corners can be dragged in any direction; Min and Max put them in order.
+                EsquinaFinal = PixToLog(e.X, e.Y)
+                EsquinaInicial = PixToLog(mvar_MouseInicialLocal.X, mvar_MouseInicialLocal.Y)
+                MinLon = Math.Min(EsquinaInicial.X, EsquinaFinal.X)
+                MaxLon = Math.Max(EsquinaInicial.X, EsquinaFinal.X)
+                MinLat = Math.Min(EsquinaInicial.Y, EsquinaFinal.Y)
+                MaxLat = Math.Max(EsquinaInicial.Y, EsquinaFinal.Y)
 
                 Me.LimitesActuales = New BoundingBox(MinLon, MaxLon, MinLat, MaxLat)
                 FrmZoom.Close()
@@ -668,12 +667,12 @@ Public Class CtrMapa
                 ' instance would change the saved entries too.
                 Me.LLenarHistoriaZoom(ClonaObjeto(Of BoundingBox)(Me.mvar_LimitesActuales))
             Case ClaseZoom.Val_EstadoZoom.Pan
-                Inicio = PixToLog(e.X, e.Y)
-                Fin = PixToLog(mvar_MouseInicialLocal.X, mvar_MouseInicialLocal.Y)
+                Fin = PixToLog(e.X, e.Y)
+                Inicio = PixToLog(mvar_MouseInicialLocal.X, mvar_MouseInicialLocal.Y)
                 ' The view moves against the drag so the content follows the mouse. Example:
                 ' dragging 2 units to the right gives DX=2, so Xmin and Xmax both drop by 2.
-                DX = Inicio.X - Fin.X
-                DY = Inicio.Y - Fin.Y
+                DX = Fin.X - Inicio.X
+                DY = Fin.Y - Inicio.Y
 
                 ''this is used to drag the map with the mouse
                 Me.mvar_LimitesActuales.Xmin -= DX
