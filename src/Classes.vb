@@ -205,10 +205,10 @@ Friend Class DibImagen : Implements IDibujo
     ''' </summary>
     Private Function BMPToByteArray(ByVal bm As Bitmap) As Byte()
         Dim vectColores() As Byte
-        Dim [long] As Int32
+        Dim longitud As Int32
 
-        [long] = bm.Width * bm.Height * 4
-        ReDim vectColores([long] - 1)
+        longitud = bm.Width * bm.Height * 4
+        ReDim vectColores(longitud - 1)
 
         Dim apos As Integer = 0
         Dim fila As Integer

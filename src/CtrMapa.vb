@@ -436,15 +436,15 @@ Public Class CtrMapa
     End Sub
 
     Private Sub ColocarTexto(ByVal Texto As String, ByVal xText As Single, ByVal yText As Single)
-        Dim Char_() As Integer
+        Dim Caracteres() As Integer
 
 
-        Char_ = RegresaCaracter(Texto)
+        Caracteres = RegresaCaracter(Texto)
         Gl.glColor3f(CSng(Me.ForeColor.R / 255), CSng(Me.ForeColor.G / 255), CSng(Me.ForeColor.B / 255))
         Gl.glRasterPos2f(xText, yText)
 
-        For i As Integer = 1 To Char_.Length
-            Glut.glutBitmapCharacter(Glut.GLUT_BITMAP_HELVETICA_12, Char_(i - 1))
+        For i As Integer = 1 To Caracteres.Length
+            Glut.glutBitmapCharacter(Glut.GLUT_BITMAP_HELVETICA_12, Caracteres(i - 1))
         Next
     End Sub
 

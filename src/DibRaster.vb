@@ -51,7 +51,7 @@ Friend Class DibRaster
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim [long] As Integer
+        Dim longitud As Integer
         Dim valor As Double
         Dim unColor As Color
 
@@ -61,8 +61,8 @@ Friend Class DibRaster
             mvarAdmiteCambioColores = True
             mvarEstructuraDeColor = cs
             mvarLimites = newGRN.MyGridHeader.SuperClon
-            [long] = 4 * newGRN.Nx * newGRN.Ny
-            ReDim mvarColores([long] - 1)
+            longitud = 4 * newGRN.Nx * newGRN.Ny
+            ReDim mvarColores(longitud - 1)
             i = 0
             ' Grid row 1 is written first, so glDrawPixels draws it at the bottom, at the Xlo, Ylo
             ' corner.
@@ -237,10 +237,10 @@ Friend Class DibRaster
     ''' </summary>
     Private Function BMPToByteArray(ByVal bm As Bitmap) As Byte()
         Dim vectColores() As Byte
-        Dim [long] As Int32
+        Dim longitud As Int32
 
-        [long] = bm.Width * bm.Height * 4
-        ReDim vectColores([long] - 1)
+        longitud = bm.Width * bm.Height * 4
+        ReDim vectColores(longitud - 1)
 
         Dim apos As Integer = 0
         Dim fila As Integer
