@@ -507,7 +507,7 @@ Public Class CtrMapa
         Graficas.LimGraf(xMin, xMax, ExpX, SepX)
         Graficas.LimGraf(yMin, yMax, ExpY, SepY)
 
-        'DoS EstO PaRa EnCoNtRaR lA MaLlA dEl AuTo
+        'Estos dos, para encontrar la malla automática
         XInicial = CInt(Int(LimitesActuales.Xmin / SepX))
         XFinal = CInt(Int(LimitesActuales.Xmax / SepX)) + 1
         xMin = XInicial * SepX
